@@ -110,7 +110,7 @@ Public Class FormTests
 
     <Test> Public Sub StartTestRunsFillTheLastTransaction()
         Form.txtConnStr.Text = ConnStr
-        Form.txtTimerInterval.Text = "300"
+        Form.txtTimerInterval.Text = "500"
         Form.btnToggleTest.PerformClick()
         WaitFor(Function() Form.txtLastID.Text <> "<none>")
         Dim firstID = CInt(Form.txtLastID.Text)
