@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 
 ''' <summary>
 ''' Single shared instance across runs, so LastID, LastTranServer and LastTranDate carry from one
-''' RunCommand to the next; the progress handler receives this same object.
+''' RunCommand to the next; the progress handler receives a copy of it.
 ''' </summary>
 Public Module bgDB
     Private WithEvents bw As New ComponentModel.BackgroundWorker
@@ -16,7 +16,13 @@ Public Module bgDB
     End Sub
 
     Public Function GetConnStr(inConnStr As String, Optional Read As Boolean = False)
-        Dim scsb As New SqlClient.SqlConnectionStringBuilder(inConnStr)
+        Dim scsb As New SqlClient.SqlConnectionStringBuilder
+        Try
+            scsb.ConnectionString = inConnStr
+        Catch ex As ArgumentException
+            ' Handed on as it is, so the worker fails to open it and logs the error.
+            Return inConnStr
+        End Try
         ' Seven seconds, so a failed server shows up as an error quickly rather than stalling the
         ' worker.
         scsb.ConnectTimeout = 7
@@ -52,6 +58,9 @@ Public Module bgDB
 
     Public Sub RunCommand(inConnStr As String, LastID As String, LastServer As String, LastTranDate As String, _
                           DataLength As Integer, MassUpdate As Boolean)
+        ' When the worker is busy this call is dropped with no message, before it changes the
+        ' shared state that the running worker reads.
+        If bw.IsBusy Then Exit Sub
         lea.LastID = LastID
         lea.DataLength = DataLength
         lea.LastTranServer = LastServer
@@ -68,10 +77,7 @@ Public Module bgDB
         wa.ConnStr = GetConnStr(inConnStr)
         wa.CmdText = "transaction_insert"
         wa.CmdType = "RunCommand"
-        ' When the worker is busy this call is dropped with no message.
-        If Not bw.IsBusy Then
-            bw.RunWorkerAsync(wa)
-        End If
+        bw.RunWorkerAsync(wa)
     End Sub
 
     Public Sub ReadNow(inConnStr As String)
@@ -127,7 +133,7 @@ Public Module bgDB
                         lea.LastTranServer = command.Parameters.Item("@Server").Value
                         lea.Type = "Inf"
                         lea.UpdateValues = True
-                        bw.ReportProgress(0, lea)
+                        bw.ReportProgress(0, lea.Copy())
                     Else
                         'excecute reader for read commands
                         Using reader As SqlDataReader = command.ExecuteReader()
@@ -138,7 +144,7 @@ Public Module bgDB
                                     lea.Type = "Inf"
                                     ' False keeps the last-transaction boxes unchanged for reads.
                                     lea.UpdateValues = False
-                                    bw.ReportProgress(0, lea)
+                                    bw.ReportProgress(0, lea.Copy())
                                 Else
                                     lea.Log = True
                                     ' LastID comes from the shared state, so it is the last value
@@ -147,7 +153,7 @@ Public Module bgDB
                                         " command ran on server " & reader.Item("ServerName")
                                     lea.Type = "Inf"
                                     lea.UpdateValues = False
-                                    bw.ReportProgress(0, lea)
+                                    bw.ReportProgress(0, lea.Copy())
                                 End If
 
                             Loop
@@ -160,7 +166,7 @@ Public Module bgDB
             lea.Message = ex.Message
             lea.Type = "Err"
             lea.UpdateValues = False
-            bw.ReportProgress(0, lea)
+            bw.ReportProgress(0, lea.Copy())
         End Try
     End Sub
 
@@ -203,6 +209,14 @@ Public Class LogEventArgs
     Public LastTranServer As String
     Public DataLength As Integer
     Public MassUpdate As Boolean
+
+    ''' <summary>
+    ''' What the progress handler gets: it runs later, on the UI thread, while the worker goes on
+    ''' changing the shared instance.
+    ''' </summary>
+    Public Function Copy() As LogEventArgs
+        Return MemberwiseClone()
+    End Function
 End Class
 
 Public Class WorkerArgs

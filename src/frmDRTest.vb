@@ -40,8 +40,13 @@ Public Class frmDRTest
 
     Private Sub btnToggleTest_Click(sender As Object, e As EventArgs) Handles btnToggleTest.Click
         If Not MainTimer.Enabled Then
-            ' The text must be a whole number above zero.
-            MainTimer.Interval = CInt(txtTimerInterval.Text)
+            ' The text must be a whole number above zero, or the test does not start.
+            Dim Interval As Integer
+            If Not Integer.TryParse(txtTimerInterval.Text, Interval) OrElse Interval < 1 Then
+                LogEvent("Timer Interval must be a whole number above zero", "Err")
+                Exit Sub
+            End If
+            MainTimer.Interval = Interval
             MainTimer.Start()
             LogEvent("Test Started", "Inf")
             btnToggleTest.Text = "Stop Test"
@@ -54,10 +59,16 @@ Public Class frmDRTest
 
     Sub MainTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MainTimer.Tick
         ' Stopped during the run so ticks cannot pile up, including through DoEvents in LogEvent.
-        ' The next interval counts from the end of the run. If RunCommand throws, the timer stays
-        ' stopped.
+        ' The next interval counts from the end of the run. A Data Length that is not a whole
+        ' number stops the test.
         MainTimer.Stop()
-        bgDB.RunCommand(txtConnStr.Text, txtLastID.Text, txtLastServer.Text, txtLastTranDate.Text, CInt(txtDataLength.Text), chkMassUpdate.Checked)
+        Dim DataLength As Integer
+        If Not Integer.TryParse(txtDataLength.Text, DataLength) Then
+            btnToggleTest.Text = "Start Test"
+            LogEvent("Test Stopped: Data Length must be a whole number", "Err")
+            Exit Sub
+        End If
+        bgDB.RunCommand(txtConnStr.Text, txtLastID.Text, txtLastServer.Text, txtLastTranDate.Text, DataLength, chkMassUpdate.Checked)
         MainTimer.Start()
     End Sub
 

@@ -71,6 +71,12 @@ Public Class FormTests
         Assert.That(timer.Enabled, [Is].False)
         Assert.That(Form.btnToggleTest.Text, [Is].EqualTo("Start Test"))
         Assert.That(Events()(0), [Is].EqualTo("Test Stopped"))
+        ' An interval that is not a whole number above zero does not start the test.
+        Form.txtTimerInterval.Text = "0"
+        Form.btnToggleTest.PerformClick()
+        Assert.That(timer.Enabled, [Is].False)
+        Assert.That(Form.btnToggleTest.Text, [Is].EqualTo("Start Test"))
+        Assert.That(Form.txtOutput.Text, Does.StartWith("Timer Interval"))
     End Sub
 
     <Test> Public Sub RepeatedEventsAreCountedNotAdded()
@@ -106,6 +112,11 @@ Public Class FormTests
         WaitFor(Function() Form.lvwOutput.Items.Count = 2)
         Dim lastErr = GetType(frmDRTest).GetField("LastEventTextErr", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Form)
         Assert.That(Events()(0), [Is].EqualTo(lastErr).And.Not.Empty)
+        ' A connection string that does not parse is logged as an error too.
+        Form.txtConnStr.Text = "Data Source=localhost,14330;Usr ID=drtest"
+        Form.btnTest.PerformClick()
+        WaitFor(Function() Form.lvwOutput.Items.Count = 3)
+        Assert.That(Events()(0), Does.Contain("usr id"))
     End Sub
 
     <Test> Public Sub StartTestRunsFillTheLastTransaction()
@@ -121,6 +132,11 @@ Public Class FormTests
         Assert.That(Form.txtLastServer.Text, [Is].EqualTo("SRVA"))
         Assert.That(CDate(Form.txtLastTranDate.Text), [Is].EqualTo(Date.Now).Within(TimeSpan.FromSeconds(5)))
         Assert.That(Events(), [Is].EqualTo({"Test Stopped", "Test Started"}))
+        ' A Data Length that is not a whole number stops a running test.
+        Form.btnToggleTest.PerformClick()
+        Form.txtDataLength.Text = ""
+        WaitFor(Function() Form.btnToggleTest.Text = "Start Test")
+        Assert.That(Events()(0), Does.StartWith("Test Stopped: Data Length"))
     End Sub
 
     <Test> Public Sub StartTestReportsDataLossDowntimeAndServerChange()
@@ -134,6 +150,13 @@ Public Class FormTests
         ' The boxes now hold the last transaction, so the next run is clean.
         bgDB.RunCommand(ConnStr, Form.txtLastID.Text, Form.txtLastServer.Text, Form.txtLastTranDate.Text, 10, False)
         WaitFor(Function() Form.txtOutput.Text = "Running")
+        Assert.That(Me.Events().Length, [Is].EqualTo(3))
+        ' A call while an insert runs is dropped, and leaves the running checks alone.
+        Dim id = CInt(Form.txtLastID.Text)
+        bgDB.RunCommand(ConnStr, Form.txtLastID.Text, Form.txtLastServer.Text, Form.txtLastTranDate.Text, 10, False)
+        bgDB.RunCommand(ConnStr, "-5", "OLDSRV", Date.Now.AddSeconds(-60).ToString(), 10, False)
+        WaitFor(Function() Form.txtLastID.Text <> CStr(id))
+        Assert.That(Form.txtLastID.Text, [Is].EqualTo(CStr(id + 1)))
         Assert.That(Me.Events().Length, [Is].EqualTo(3))
     End Sub
 
