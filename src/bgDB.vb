@@ -123,7 +123,7 @@ Public Module bgDB
                         lea.LastID = command.Parameters.Item("@ID").Value
                         'check for downtime
                         If Not lea.LastTranDate = Nothing AndAlso DateDiff(DateInterval.Second, lea.LastTranDate, command.Parameters.Item("@DateTime").Value) > 5 Then
-                            lea.Messages.Add("Downtime detected: " & CStr(DateDiff(DateInterval.Second, lea.LastTranDate, command.Parameters.Item("@DateTime").Value)) & " seconds")
+                            lea.Messages.Add("Downtime detected: " & DateDiff(DateInterval.Second, lea.LastTranDate, command.Parameters.Item("@DateTime").Value) & " seconds")
                         End If
                         lea.LastTranDate = command.Parameters.Item("@DateTime").Value
                         'check for server change
@@ -135,7 +135,7 @@ Public Module bgDB
                         lea.UpdateValues = True
                         bw.ReportProgress(0, lea.Copy())
                     Else
-                        'excecute reader for read commands
+                        'execute reader for read commands
                         Using reader As SqlDataReader = command.ExecuteReader()
                             Do While reader.Read()
                                 If args.CmdType = "TestConnection" Then
